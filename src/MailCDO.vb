@@ -1,0 +1,2 @@
+Class MailCDO
+End Class
