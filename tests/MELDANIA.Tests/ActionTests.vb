@@ -1,0 +1,16 @@
+Public Class ActionTests
+    <Fact> Sub ActionAStampsFinishedStatusesAndOtherwiseTakesTheTaskEndDate()
+        OpenPlan()
+        Dim tasks = Ref("Gantt[Task]"), endDates = Ref("Gantt[End]")
+        Dim stamped As Double = Host.Evaluate("ActionA", "Closed", "Build", tasks, endDates)
+        Assert.InRange(stamped, Now.ToOADate() - 0.01, Now.ToOADate() + 0.01)
+        Assert.Equal(46094.0, Host.Evaluate("ActionA", "Open", "Build", tasks, endDates))
+        Assert.Equal(46094.0, Host.Evaluate("ActionA", Nothing, "Build", tasks, endDates))
+        Assert.Equal("1.2", Host.Evaluate("ActionB", "Build", tasks, Ref("Gantt[WBS]")))
+    End Sub
+
+    Friend Shared Function Ref(ByVal address As String) As ExcelReference
+        Dim r = Host.Application.Range(address)
+        Return New ExcelReference(r.R1 - 1, r.R2 - 1, r.C1 - 1, r.C2 - 1, r.Sheet)
+    End Function
+End Class

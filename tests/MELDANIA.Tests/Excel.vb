@@ -1,0 +1,59 @@
+Imports System.Windows.Forms
+
+''' <summary>
+''' Joins the add-in as the host does: loads MELDANIA.dna once (AutoOpen), opens a workbook written
+''' for the test (ON.WINDOW), and answers the dialogs the add-in shows, keeping their texts.
+''' </summary>
+Public Module Excel
+    Private Loaded As Boolean
+    Public ReadOnly Said As New List(Of String)
+
+    Public ReadOnly Property XLApp As ExcelStandIn.Application
+        Get
+            Return Host.Application
+        End Get
+    End Property
+
+    ''' <summary>Opens a workbook of the sample's sheets, with its lines replaced or added.</summary>
+    Public Function Open(ByVal name As String, ParamArray ByVal lines As String()) As Workbook
+        If Not Loaded Then Host.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MELDANIA.dna"))
+        Loaded = True
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "meldania-tests")
+        IO.Directory.CreateDirectory(folder)
+        Dim path = IO.Path.Combine(folder, name)
+        IO.File.WriteAllLines(path, lines.Select(Function(l) l.Replace("|", vbTab)))
+        Return Host.Open(path)
+    End Function
+
+    ''' <summary>A workbook with Gantt, Milestone, Action, Resource, Contact and Settings, and extra lines.</summary>
+    Public Function OpenPlan(Optional ByVal extra As String() = Nothing, Optional ByVal name As String = "Plan.xlsm") As Workbook
+        Dim lines = IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Plan.xlsm")).Select(Function(l) l.Replace(vbTab, "|"))
+        Return Open(name, lines.Concat(If(extra, {})).ToArray())
+    End Function
+
+    ''' <summary>Answers the next dialogs in order: a button's text, or text typed into an input box then OK.</summary>
+    Public Sub Answer(ParamArray ByVal replies As String())
+        Said.Clear()
+        Dim queue As New Queue(Of String)(replies)
+        Dim seen As New HashSet(Of Form)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso seen.Add(x)).ToList()
+                                       Said.Add(Host.Describe(f))
+                                       Dim reply = If(queue.Count > 0, queue.Dequeue(), "OK")
+                                       Dim buttons = Controls(f).OfType(Of Button)()
+                                       Dim button = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = reply)
+                                       If button Is Nothing Then
+                                           Controls(f).OfType(Of TextBox)().First().Text = reply
+                                           button = buttons.First(Function(b) b.Text.Replace("&", "") = "OK")
+                                       End If
+                                       button.PerformClick()
+                                   Next
+                               End Sub
+        timer.Start()
+    End Sub
+
+    Private Function Controls(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Controls(x)))
+    End Function
+End Module
