@@ -42,10 +42,12 @@ Namespace ExcelStandIn
                     Return CDbl(count)
                 Case X.xlcWorkbookActivate : app.ActiveWorkbook.Sheets(CStr(a(0))).Activate()
                 Case X.xlfGetDocument : Return app.ActiveWorkbook.Name
-                Case X.xlcOnSheet : Host.OnSheet(CStr(a(0))) = CStr(a(1))
-                Case X.xlcOnWindow : Host.OnWindow = CStr(a(1))
-                Case X.xlcOnTime : Host.OnTime.Add(Tuple.Create(CDbl(a(0)), CStr(a(1))))
-                Case X.xlcOnKey : Host.OnKey(CStr(a(0))) = CStr(a(1))
+                Case X.xlcOnSheet To X.xlcOnKey
+                    If fn = X.xlcOnSheet Then Host.OnSheet(CStr(a(0))) = CStr(a(1))
+                    If fn = X.xlcOnWindow Then Host.OnWindow = CStr(a(1))
+                    If fn = X.xlcOnTime Then Host.OnTime.Add(Tuple.Create(CDbl(a(0)), CStr(a(1))))
+                    If fn = X.xlcOnKey Then Host.OnKey(CStr(a(0))) = CStr(a(1))
+                    Host.Say({"ON.SHEET", "ON.WINDOW", "ON.TIME", "ON.KEY"}(fn - X.xlcOnSheet) & " " & Host.Show(a(0)) & " -> " & CStr(a(1)))
                 Case X.xlfNow : Return Now.ToOADate()
                 Case X.xlcMessage
                     StatusText = If(CBool(a(0)), CStr(a(1)), "")

@@ -809,7 +809,7 @@ Namespace ExcelStandIn
     End Class
 
     Public Class Axis
-        Private MinValue, MaxValue As Double
+        Friend MinValue, MaxValue As Double
 
         Public Property MinimumScale As Double
             Get
@@ -906,7 +906,7 @@ Namespace ExcelStandIn
         Public Sub New()
             For Each name In {"Cell", "Row", "Column"}
                 Dim bar As New CommandBar With {.Name = name, .BuiltIn = True}
-                bar.Reset()
+                bar.Fill()
                 Bars.Add(bar)
             Next
         End Sub
@@ -937,13 +937,17 @@ Namespace ExcelStandIn
 
         ''' <summary>Gives a built-in bar back its built-in controls (Row holds Row Height, ID 541).</summary>
         Public Sub Reset()
+            Fill()
+            Host.Say("command bar " & Name & " reset")
+        End Sub
+
+        Friend Sub Fill()
             Controls.List.Clear()
             If BuiltIn Then
                 For Each c In {"Cut:21", "Copy:19", "Paste:22", If(Name = "Row", "Row Height...:541", "Format Cells...:855")}
                     Controls.List.Add(New CommandBarControl With {.Caption = c.Split(":"c)(0), .ID = CInt(c.Split(":"c)(1))})
                 Next
             End If
-            Host.Say("command bar " & Name & " reset")
         End Sub
 
         Public Sub Delete()

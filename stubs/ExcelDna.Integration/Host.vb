@@ -239,8 +239,8 @@ Namespace ExcelStandIn
                     Case "name" : book.Names.List.Add(New Name(f(1), f(2), If(f.Length > 3, f(3), ""), f.Length <= 4 OrElse CBool(f(4))))
                     Case "chart"
                         Dim chart As New ChartObject(sheet, f(1))
-                        chart.Chart.DateAxis.MinimumScale = CDbl(Parse(f(2)))
-                        chart.Chart.DateAxis.MaximumScale = CDbl(Parse(f(3)))
+                        chart.Chart.DateAxis.MinValue = CDbl(Parse(f(2)))
+                        chart.Chart.DateAxis.MaxValue = CDbl(Parse(f(3)))
                         sheet.Charts.Add(chart)
                     Case "series" : sheet.Charts.Last().Chart.Series.Add(New Series(f(1), CInt(f(2))))
                 End Select

@@ -62,8 +62,9 @@ Module Program
     End Sub
 
     Private Sub Execute(ByVal line As String)
-        Dim words = Regex.Matches(line, """[^""]*""|\S+").Cast(Of Match).Select(Function(m) m.Value).ToList()
-        If words.Count = 0 OrElse words(0).StartsWith("#") Then Return
+        Dim raw = Regex.Matches(line, """[^""]*""|\S+").Cast(Of Match).Select(Function(m) m.Value).ToList()
+        If raw.Count = 0 OrElse raw(0).StartsWith("#") Then Return
+        Dim words = raw.Select(Function(w) w.Trim(""""c)).ToList()
         Dim rest = words.Skip(2).ToArray()
         Dim app = Host.Application
         Select Case words(0).ToLowerInvariant()
@@ -71,13 +72,13 @@ Module Program
             Case "sheet" : app.ActiveWorkbook.Sheets(words(1)).Activate()
             Case "select"
                 If words(1) = "chart" Then app.ActiveSheet.Charts(0).Activate() Else app.Range(words(1)).Select()
-            Case "run" : Show(Host.Run(words(1), rest.Select(Function(w) w.Trim(""""c)).ToArray()))
-            Case "eval" : Show(Host.Evaluate(words(1), rest.Select(AddressOf Argument).ToArray()))
+            Case "run" : Host.Run(words(1), rest)
+            Case "eval" : Console.WriteLine("  = " & Host.Show(Host.Evaluate(words(1), raw.Skip(2).Select(AddressOf Argument).ToArray())))
             Case "ribbon" : Host.PressRibbon(words(1))
             Case "control"
-                Dim control = app.CommandBars(words(1)).Controls.List.First(Function(c) c.Caption = words(2).Trim(""""c))
+                Dim control = app.CommandBars(words(1)).Controls.List.First(Function(c) c.Caption = words(2))
                 For Each caption In rest
-                    control = control.Controls.List.First(Function(c) c.Caption = caption.Trim(""""c))
+                    control = control.Controls.List.First(Function(c) c.Caption = caption)
                 Next
                 If control.Enabled AndAlso control.OnAction <> "" Then Host.Run(control.OnAction)
             Case "menu"
@@ -89,10 +90,6 @@ Module Program
             Case "print" : Print(words(1))
             Case Else : Console.WriteLine("  commands: open FILE | sheet NAME | select A1|A1:B2|chart | run MACRO [ARG...] | eval FUNCTION [ARG...] | ribbon ID | control BAR CAPTION... | menu BAR MENU COMMAND | key KEY | wait SECONDS | print SHEET|names|toolbars|menus|bars|chart|status")
         End Select
-    End Sub
-
-    Private Sub Show(ByVal result As Object)
-        If result IsNot Nothing Then Console.WriteLine("  = " & Host.Show(result))
     End Sub
 
     ''' <summary>"text", numbers, TRUE/FALSE, or a reference: A1, Sheet!A1, A1:B2, Table[Column].</summary>
