@@ -2,8 +2,8 @@
 # Builds the add-in, the Excel stand-in and the tests, then runs the tests under Mono and Xvfb.
 set -euo pipefail
 cd "$(dirname "$0")"
-dotnet build tests/MELDANIA.Tests/MELDANIA.Tests.vbproj -nologo -v q
-dotnet build stubs/ExcelHost/ExcelHost.vbproj -nologo -v q
+dotnet build tests/MELDANIA.Tests/MELDANIA.Tests.vbproj -nologo -v q -clp:ErrorsOnly
+dotnet build stubs/ExcelHost/ExcelHost.vbproj -nologo -v q -clp:ErrorsOnly
 log=$(mktemp)
 set +e
 MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \

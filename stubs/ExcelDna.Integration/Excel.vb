@@ -170,8 +170,8 @@ Namespace ExcelStandIn
                 Host.Say("backup written: " & backup)
             End If
             WorkbookFile.Write(Me, fileName)
-            Name = IO.Path.GetFileName(fileName)
-            Path = IO.Path.GetDirectoryName(fileName)
+            Name = IO.Path.GetFileName(fileName.Replace("\", "/"))
+            Path = IO.Path.GetDirectoryName(fileName.Replace("\", "/"))
         End Sub
 
         Public Sub SaveCopyAs(ByVal fileName As String)
@@ -649,7 +649,7 @@ Namespace ExcelStandIn
                 Sheet.Row(r).Hidden = Not shown
                 If Not shown Then hidden += 1
             Next
-            Host.Say(Sheet.Name & ": " & hidden & " row(s) hidden by the filter")
+            If Criteria.Count > 0 Then Host.Say(Sheet.Name & ": " & hidden & " row(s) hidden by the filter")
         End Sub
 
         Private Shared Function Matches(ByVal cell As String, ByVal criteria As String) As Boolean

@@ -9,8 +9,4 @@ Public Class ActionTests
         Assert.Equal("1.2", Host.Evaluate("ActionB", "Build", tasks, Ref("Gantt[WBS]")))
     End Sub
 
-    Friend Shared Function Ref(ByVal address As String) As ExcelReference
-        Dim r = Host.Application.Range(address)
-        Return New ExcelReference(r.R1 - 1, r.R2 - 1, r.C1 - 1, r.C2 - 1, r.Sheet)
-    End Function
 End Class

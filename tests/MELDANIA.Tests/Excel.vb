@@ -31,6 +31,38 @@ Public Module Excel
         Return Open(name, lines.Concat(If(extra, {})).ToArray())
     End Function
 
+    Public Function Sheet(ByVal name As String) As Worksheet
+        Return XLApp.ActiveWorkbook.Sheets(name)
+    End Function
+
+    ''' <summary>Adds copies of the table's first data row until it has that many data rows.</summary>
+    Public Sub Grow(ByVal name As String, ByVal dataRows As Integer)
+        Dim s = Sheet(name)
+        While s.Table.DataRows < dataRows
+            Dim copy As New Row
+            copy.Cells.AddRange(s.Rows(1).Cells)
+            s.Rows.Insert(s.Table.DataRows + 1, copy)
+            s.Table.DataRows += 1
+        End While
+    End Sub
+
+    ''' <summary>The first cells of the sheet's visible data rows.</summary>
+    Public Function Visible(ByVal name As String) As String()
+        Dim s = Sheet(name)
+        Return Enumerable.Range(2, s.Table.DataRows).Where(Function(r) Not s.Row(r).Hidden).Select(Function(r) Host.Show(s.Cell(r, 1))).ToArray()
+    End Function
+
+    ''' <summary>Activates the sheet and selects a cell, as the user does before a command.</summary>
+    Public Sub SelectCell(ByVal name As String, ByVal address As String)
+        If XLApp.ActiveSheet IsNot Sheet(name) Then Sheet(name).Activate()
+        Sheet(name).Range(address).Select()
+    End Sub
+
+    Public Function Ref(ByVal address As String) As ExcelReference
+        Dim r = XLApp.Range(address)
+        Return New ExcelReference(r.R1 - 1, r.R2 - 1, r.C1 - 1, r.C2 - 1, r.Sheet)
+    End Function
+
     ''' <summary>Answers the next dialogs in order: a button's text, or text typed into an input box then OK.</summary>
     Public Sub Answer(ParamArray ByVal replies As String())
         Said.Clear()
