@@ -6,6 +6,7 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Module Excel
     Private Loaded As Boolean
+    Private Answering As Timer
     Public ReadOnly Said As New List(Of String)
 
     Public ReadOnly Property XLApp As ExcelStandIn.Application
@@ -16,6 +17,7 @@ Public Module Excel
 
     ''' <summary>Opens a workbook of the sample's sheets, with its lines replaced or added.</summary>
     Public Function Open(ByVal name As String, ParamArray ByVal lines As String()) As Workbook
+        If Not Loaded Then Host.Out = IO.TextWriter.Null
         If Not Loaded Then Host.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MELDANIA.dna"))
         Loaded = True
         Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "meldania-tests")
@@ -68,8 +70,9 @@ Public Module Excel
         Said.Clear()
         Dim queue As New Queue(Of String)(replies)
         Dim seen As New HashSet(Of Form)
-        Dim timer As New Timer With {.Interval = 50}
-        AddHandler timer.Tick, Sub()
+        If Answering IsNot Nothing Then Answering.Dispose()
+        Answering = New Timer With {.Interval = 50}
+        AddHandler Answering.Tick, Sub()
                                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso seen.Add(x)).ToList()
                                        Said.Add(Host.Describe(f))
                                        Dim reply = If(queue.Count > 0, queue.Dequeue(), "OK")
@@ -82,7 +85,7 @@ Public Module Excel
                                        button.PerformClick()
                                    Next
                                End Sub
-        timer.Start()
+        Answering.Start()
     End Sub
 
     Private Function Controls(ByVal c As Control) As IEnumerable(Of Control)
