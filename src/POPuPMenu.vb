@@ -43,7 +43,7 @@ Module POPuPMenu
             .Caption = "Shift Left"
             .FaceId = 71
             ' OnAction names a macro Excel looks up when the button is clicked.
-            .OnAction = "GanttChart_ShiftLeft"
+            .OnAction = "MELDANIA_ShiftLeft"
         End With
         'Create a new submenu.
         SubMenu = myBar.Controls.Add([Type]:=FirstMenuPos)

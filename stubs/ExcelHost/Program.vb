@@ -14,11 +14,19 @@ Module Program
     Private WithEvents Pump As New Timer With {.Interval = 50}
     Private WithEvents Watch As New Timer With {.Interval = 100}
 
+    ''' <summary>The add-in runs in a domain of its own, as under Excel-DNA, where no program is the entry assembly.</summary>
     <STAThread> Sub Main(ByVal args As String())
         If args.Length < 2 Then
             Console.WriteLine("usage: ExcelHost.exe MELDANIA.dna WORKBOOK < commands")
             Return
         End If
+        Dim domain = AppDomain.CreateDomain("MELDANIA", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        domain.SetData("args", args)
+        domain.DoCallBack(AddressOf Start)
+    End Sub
+
+    Private Sub Start()
+        Dim args As String() = AppDomain.CurrentDomain.GetData("args")
         Host.Load(args(0))
         Host.Open(args(1))
         Dim reader As New Threading.Thread(Sub()
@@ -77,13 +85,13 @@ Module Program
             Case "ribbon" : Host.PressRibbon(words(1))
             Case "control"
                 Dim control = app.CommandBars(words(1)).Controls.List.First(Function(c) c.Caption = words(2))
-                For Each caption In rest
+                For Each caption In words.Skip(3)
                     control = control.Controls.List.First(Function(c) c.Caption = caption)
                 Next
                 If control.Enabled AndAlso control.OnAction <> "" Then Host.Run(control.OnAction)
             Case "menu"
                 Dim menu = CApi.MenuBars(CInt(words(1))).First(Function(m) m.Name = words(2))
-                Dim command = menu.Items.First(Function(c) c.Name = rest(0))
+                Dim command = menu.Items.First(Function(c) c.Name = words(3))
                 If menu.Enabled AndAlso command.Enabled AndAlso command.Macro <> "" Then Host.Run(command.Macro)
             Case "key" : Host.PressKey(words(1))
             Case "wait" : Host.Wait(CDbl(words(1)))
