@@ -62,14 +62,14 @@ Namespace ExcelStandIn
                 Case X.xlcAddTool
                     Dim tools(,) As Object = a(2)
                     For r = tools.GetUpperBound(0) To 0 Step -1
-                        Toolbars(CStr(a(0))).Insert(CInt(a(1)) - 1, {tools(r, 0), tools(r, 1)})
+                        Toolbar(a(0)).Insert(CInt(a(1)) - 1, {tools(r, 0), tools(r, 1)})
                     Next
                     Host.Say(tools.GetLength(0) & " tool(s) added to " & a(0))
                 Case X.xlcShowToolbar
-                    Dim bar = Toolbars(CStr(a(0)))
+                    Dim bar = Toolbar(a(0))
                     Host.Say("toolbar " & a(0) & " visible = " & a(1))
                 Case X.xlcDeleteTool
-                    Toolbars(CStr(a(0))).RemoveAt(CInt(a(1)) - 1)
+                    Toolbar(a(0)).RemoveAt(CInt(a(1)) - 1)
                     Host.Say("tool " & a(1) & " deleted from " & a(0))
                 Case X.xlfGetTool
                     Dim bar As List(Of Object()) = Nothing
@@ -126,6 +126,11 @@ Namespace ExcelStandIn
                 Case Else : Throw New NotSupportedException("C API function " & fn)
             End Select
             Return True
+        End Function
+
+        Private Function Toolbar(ByVal name As Object) As List(Of Object())
+            If Not Toolbars.ContainsKey(CStr(name)) Then Throw New ArgumentException("no toolbar " & CStr(name))
+            Return Toolbars(CStr(name))
         End Function
 
         ''' <summary>[Book]Sheet!A1 or Sheet!Table[]; a name that needs quotes and has none is #REF!.</summary>

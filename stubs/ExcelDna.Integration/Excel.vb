@@ -9,7 +9,6 @@ Namespace ExcelStandIn
     Public Class Application
         Public ReadOnly Workbooks As New List(Of Workbook)
         Public ActiveWorkbook As Workbook
-        Public Selection As Object
         Public ActiveChart As Chart
         Public ReadOnly ActiveWindow As New Window
         Public ReadOnly CommandBars As New CommandBars
@@ -30,6 +29,16 @@ Namespace ExcelStandIn
                 If ActiveWorkbook Is Nothing Then Return Nothing
                 Return ActiveWorkbook.ActiveSheet
             End Get
+        End Property
+
+        ''' <summary>Each sheet keeps its own selection, the active cell until something else is selected.</summary>
+        Public Property Selection As Object
+            Get
+                Return If(ActiveSheet.Selected, ActiveCell)
+            End Get
+            Set(ByVal value As Object)
+                ActiveSheet.Selected = value
+            End Set
         End Property
 
         Public ReadOnly Property ActiveCell As Range
@@ -261,6 +270,7 @@ Namespace ExcelStandIn
         Public ReadOnly Drawings As New List(Of DrawingObject)
         Public DisplayHeadings As Boolean = True
         Public ActiveRow As Integer = 1, ActiveColumn As Integer = 1
+        Public Selected As Object
         Private Visibility As Integer = -1
 
         Public Sub New(ByVal book As Workbook, ByVal name As String)
@@ -321,7 +331,6 @@ Namespace ExcelStandIn
 
         Public Sub Activate()
             Book.ActiveSheet = Me
-            Host.Application.Selection = New Range(Me, ActiveRow, ActiveColumn, ActiveRow, ActiveColumn)
             Host.Say("sheet " & Name & " active")
             Host.SheetActivated(Me)
         End Sub
@@ -898,6 +907,10 @@ Namespace ExcelStandIn
         Public Anchor1, Anchor2 As String
         Public Text As String
         Public Patterns As Object()
+
+        Public Overrides Function ToString() As String
+            Return "drawing object of type " & Type & " at " & Anchor1
+        End Function
     End Class
 
     Public Class CommandBars

@@ -166,7 +166,6 @@ Namespace ExcelStandIn
             Dim book = WorkbookFile.Read(path)
             Application.Workbooks.Add(book)
             Application.ActiveWorkbook = book
-            Application.Selection = New Range(book.ActiveSheet, 1, 1, 1, 1)
             Say("opened " & book.Name & " (" & book.SheetList.Count & " sheets), " & book.ActiveSheet.Name & " active")
             Fire(OnWindow)
             Return book
