@@ -27,10 +27,13 @@ Public Module Excel
         Return Host.Open(path)
     End Function
 
-    ''' <summary>A workbook with Gantt, Milestone, Action, Resource, Contact and Settings, and extra lines.</summary>
-    Public Function OpenPlan(Optional ByVal extra As String() = Nothing, Optional ByVal name As String = "Plan.xlsm") As Workbook
-        Dim lines = IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Plan.xlsm")).Select(Function(l) l.Replace(vbTab, "|"))
-        Return Open(name, lines.Concat(If(extra, {})).ToArray())
+    ''' <summary>A workbook like the sample: Gantt, Milestone, Action, Resource, Contact and Settings.</summary>
+    Public Function OpenPlan(Optional ByVal name As String = "Plan.xlsm") As Workbook
+        Return Open(name, PlanLines())
+    End Function
+
+    Public Function PlanLines() As String()
+        Return IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Plan.xlsm")).Select(Function(l) l.Replace(vbTab, "|")).ToArray()
     End Function
 
     Public Function Sheet(ByVal name As String) As Worksheet
@@ -82,7 +85,7 @@ Public Module Excel
                                            Controls(f).OfType(Of TextBox)().First().Text = reply
                                            button = buttons.First(Function(b) b.Text.Replace("&", "") = "OK")
                                        End If
-                                       button.PerformClick()
+                                       f.BeginInvoke(New MethodInvoker(AddressOf button.PerformClick))
                                    Next
                                End Sub
         Answering.Start()
