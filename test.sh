@@ -4,9 +4,10 @@ set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build tests/MELDANIA.Tests/MELDANIA.Tests.vbproj -nologo -v q -clp:ErrorsOnly
 dotnet build stubs/ExcelHost/ExcelHost.vbproj -nologo -v q -clp:ErrorsOnly
+packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: *//')
 log=$(mktemp)
 set +e
-MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
+MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
   tests/MELDANIA.Tests/bin/Debug/net48/MELDANIA.Tests.dll -parallel none 2>&1 | tee "$log"
 rc=${PIPESTATUS[0]}
 set -e

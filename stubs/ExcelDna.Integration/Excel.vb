@@ -119,9 +119,29 @@ Namespace ExcelStandIn
     End Class
 
     Public Class Window
-        Public DisplayOutline As Boolean = True
-        Public ScrollRow As Integer = 1
+        Private Outline As Boolean = True
+        Private Scroll As Integer = 1
         Private ZoomValue As Double = 100
+
+        Public Property DisplayOutline As Boolean
+            Get
+                Return Outline
+            End Get
+            Set(ByVal value As Boolean)
+                Outline = value
+                Host.Say("DisplayOutline = " & value)
+            End Set
+        End Property
+
+        Public Property ScrollRow As Integer
+            Get
+                Return Scroll
+            End Get
+            Set(ByVal value As Integer)
+                Scroll = value
+                Host.Say("ScrollRow = " & value)
+            End Set
+        End Property
 
         Public Property DisplayHeadings As Boolean
             Get

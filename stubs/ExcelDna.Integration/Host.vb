@@ -192,6 +192,10 @@ Namespace ExcelStandIn
                 Windows.Forms.Application.DoEvents()
                 Threading.Thread.Sleep(20)
             End While
+            RunDue()
+        End Sub
+
+        Public Sub RunDue()
             For Each due In OnTime.Where(Function(x) x.Item1 <= Now.ToOADate()).ToList()
                 OnTime.Remove(due)
                 Fire(due.Item2)

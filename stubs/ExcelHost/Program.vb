@@ -66,6 +66,8 @@ Module Program
                 Console.WriteLine("  error: " & ex.Message)
             End Try
             Pump.Start()
+        Else
+            Host.RunDue()
         End If
     End Sub
 
