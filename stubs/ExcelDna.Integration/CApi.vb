@@ -66,7 +66,7 @@ Namespace ExcelStandIn
                     Next
                     Host.Say(tools.GetLength(0) & " tool(s) added to " & a(0))
                 Case X.xlcShowToolbar
-                    Dim bar = Toolbar(a(0))
+                    Call Toolbar(a(0))
                     Host.Say("toolbar " & a(0) & " visible = " & a(1))
                 Case X.xlcDeleteTool
                     Toolbar(a(0)).RemoveAt(CInt(a(1)) - 1)
@@ -82,7 +82,7 @@ Namespace ExcelStandIn
                     Host.Say("menu bar " & id & " added")
                     Return CDbl(id)
                 Case X.xlfShowBar
-                    Dim bar = MenuBars(CInt(a(0)))
+                    If Not MenuBars.ContainsKey(CInt(a(0))) Then Throw New ArgumentException("no menu bar " & CStr(a(0)))
                     ActiveBar = CInt(a(0))
                     Host.Say("menu bar " & ActiveBar & " shown")
                 Case X.xlfAddMenu

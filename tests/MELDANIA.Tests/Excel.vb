@@ -17,9 +17,11 @@ Public Module Excel
 
     ''' <summary>Opens a workbook of the sample's sheets, with its lines replaced or added.</summary>
     Public Function Open(ByVal name As String, ParamArray ByVal lines As String()) As Workbook
-        If Not Loaded Then Host.Out = IO.TextWriter.Null
-        If Not Loaded Then Host.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MELDANIA.dna"))
-        Loaded = True
+        If Not Loaded Then
+            Host.Out = IO.TextWriter.Null
+            Host.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MELDANIA.dna"))
+            Loaded = True
+        End If
         Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "meldania-tests")
         IO.Directory.CreateDirectory(folder)
         Dim path = IO.Path.Combine(folder, name)
