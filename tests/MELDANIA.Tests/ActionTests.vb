@@ -1,4 +1,5 @@
 Public Class ActionTests
+    Inherits AddInTests
     <Fact> Sub ActionAStampsFinishedStatusesAndOtherwiseTakesTheTaskEndDate()
         OpenPlan()
         Dim tasks = Ref("Gantt[Task]"), endDates = Ref("Gantt[End]")

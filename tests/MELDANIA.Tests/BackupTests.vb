@@ -1,5 +1,6 @@
 ''' <summary>J14: AutoRecover, saving over itself with or without a backup, time-stamped copies.</summary>
 Public Class BackupTests
+    Inherits AddInTests
     Private ReadOnly Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "meldania-tests")
 
     <Fact> Sub AutoRecoverIsSwitchedOnAndItsPeriodShown()

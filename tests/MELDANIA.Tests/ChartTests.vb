@@ -1,5 +1,6 @@
 ''' <summary>J9 and J10: zoom and shift of GanttChart's date axis, and the axis resolution.</summary>
 Public Class ChartTests
+    Inherits AddInTests
     Private Function Axis() As Double()
         Dim a = Sheet("Gantt").ChartObjects("GanttChart").Chart.Axes(1)
         Return {a.MinimumScale, a.MaximumScale}

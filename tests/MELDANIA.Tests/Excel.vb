@@ -17,17 +17,21 @@ Public Module Excel
 
     ''' <summary>Opens a workbook of the sample's sheets, with its lines replaced or added.</summary>
     Public Function Open(ByVal name As String, ParamArray ByVal lines As String()) As Workbook
-        If Not Loaded Then
-            Host.Out = IO.TextWriter.Null
-            Host.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MELDANIA.dna"))
-            Loaded = True
-        End If
+        Load()
         Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "meldania-tests")
         IO.Directory.CreateDirectory(folder)
         Dim path = IO.Path.Combine(folder, name)
         IO.File.WriteAllLines(path, lines.Select(Function(l) l.Replace("|", vbTab)))
         Return Host.Open(path)
     End Function
+
+    ''' <summary>Loads MELDANIA.dna once, as the host does at start.</summary>
+    Public Sub Load()
+        If Loaded Then Return
+        Host.Out = IO.TextWriter.Null
+        Host.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MELDANIA.dna"))
+        Loaded = True
+    End Sub
 
     ''' <summary>A workbook like the sample: Gantt, Milestone, Action, Resource, Contact and Settings.</summary>
     Public Function OpenPlan(Optional ByVal name As String = "Plan.xlsm") As Workbook
@@ -97,3 +101,14 @@ Public Module Excel
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Controls(x)))
     End Function
 End Module
+
+''' <summary>
+''' The test classes' base: the add-in is loaded before a test method runs, as in Excel. Mono sets a
+''' module's fields when it compiles a method that reads them, and InitModule's ask Excel for the
+''' loaded add-in's path.
+''' </summary>
+Public MustInherit Class AddInTests
+    Protected Sub New()
+        Load()
+    End Sub
+End Class

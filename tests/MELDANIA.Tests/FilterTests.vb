@@ -1,5 +1,6 @@
 ''' <summary>J12: filters on the selected cell, the default filters and the filter state.</summary>
 Public Class FilterTests
+    Inherits AddInTests
     Private Function Filter(ByVal sheetName As String, ByVal cell As String) As String()
         SelectCell(sheetName, cell)
         Host.Run("MELDANIA_Filter")

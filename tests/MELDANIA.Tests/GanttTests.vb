@@ -1,5 +1,6 @@
 ''' <summary>J4: the Gantt chart functions, as Excel calls them from a cell of the Gantt table.</summary>
 Public Class GanttTests
+    Inherits AddInTests
     <Fact> Sub SpansComeFromStartEndAndProgressByTheFormulaFlag()
         OpenPlan()
         SelectCell("Gantt", "I4")

@@ -1,5 +1,6 @@
 ''' <summary>J1 to J3: load and unload, the workbook check on window activation, sheet activation notices.</summary>
 Public Class HostJoinTests
+    Inherits AddInTests
     <Fact> Sub LoadHooksWindowActivationWithoutLicenceCheckAndUnloadSaysSo()
         OpenPlan()
         Assert.Equal("MELDANIA_WorkbookOpenEvent", Host.OnWindow)

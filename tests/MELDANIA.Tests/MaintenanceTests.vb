@@ -1,5 +1,6 @@
 ''' <summary>J21 to J24: name hiding, the execution timer, Gantt chart maintenance, system and key maintenance.</summary>
 Public Class MaintenanceTests
+    Inherits AddInTests
     Private Function Shown() As Boolean()
         Return XLApp.ActiveWorkbook.Names.List.Select(Function(n) n.Visible).ToArray()
     End Function

@@ -1,5 +1,6 @@
 ''' <summary>J25 to J28: the menu bar sample, the popup menu, the row context menu and drawing objects.</summary>
 Public Class MenuAndDrawingTests
+    Inherits AddInTests
     <Fact> Sub MenuBarSampleBuildsItsMenusAndItsCommandShowsTheActiveBar()
         OpenPlan()
         Answer("OK")

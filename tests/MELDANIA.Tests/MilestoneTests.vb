@@ -1,5 +1,6 @@
 ''' <summary>J5: the Milestone functions feeding the chart.</summary>
 Public Class MilestoneTests
+    Inherits AddInTests
     <Fact> Sub FinishedMilestonesPlotTodayOthersTheirTaskEnd()
         OpenPlan()
         SelectCell("Milestone", "F3")

@@ -1,5 +1,6 @@
 ''' <summary>J11: the sheet navigation commands.</summary>
 Public Class NavigationTests
+    Inherits AddInTests
     <Fact> Sub SelectCommandsGoToTheirSheetWithItsCheckOrReapplyTheLastFilter()
         OpenPlan()
         For Each pair In {"Task:Gantt", "Action:Action", "Milestone:Milestone", "Ressource:Resource"}

@@ -1,5 +1,6 @@
 ''' <summary>J7: the Resource functions.</summary>
 Public Class ResourceTests
+    Inherits AddInTests
     <Fact> Sub MonthDateAndTaskStart()
         OpenPlan()
         SelectCell("Resource", "D3")

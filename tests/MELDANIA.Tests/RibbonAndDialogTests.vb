@@ -2,6 +2,7 @@ Imports System.Windows.Forms
 
 ''' <summary>J18 to J20: ribbon buttons, the warning window and the status bar.</summary>
 Public Class RibbonAndDialogTests
+    Inherits AddInTests
     <Fact> Sub RibbonButtonsRunTheCommandByIdOrByTag()
         OpenPlan()
         SelectCell("Gantt", "A2")

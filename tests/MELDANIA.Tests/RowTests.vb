@@ -1,5 +1,6 @@
 ''' <summary>J8: creating and deleting rows with the + and - buttons and the ribbon's create and delete.</summary>
 Public Class RowTests
+    Inherits AddInTests
     <Fact> Sub PlusAddsARowBelowTheActiveOneMarkedButOnGantt()
         OpenPlan()
         SelectCell("Milestone", "B3")

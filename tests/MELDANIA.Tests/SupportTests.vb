@@ -1,5 +1,6 @@
 ''' <summary>J15 to J17: the help window, the logs and errors, registration and the licence check.</summary>
 Public Class SupportTests
+    Inherits AddInTests
     <Fact> Sub HelpShowsAboutTextAndItsButtonsRegisterOrShowTheLog()
         OpenPlan()
         Answer("Register", "")

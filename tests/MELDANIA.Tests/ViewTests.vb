@@ -1,5 +1,6 @@
 ''' <summary>J13: read mode, full screen and the fitted view.</summary>
 Public Class ViewTests
+    Inherits AddInTests
     Private Function Headings() As Boolean()
         Return {"Contact", "Resource", "Milestone", "Action", "Gantt"}.Select(Function(s) Sheet(s).DisplayHeadings).ToArray()
     End Function
