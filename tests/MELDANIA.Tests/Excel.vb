@@ -17,7 +17,6 @@ Public Module Excel
 
     ''' <summary>Opens a workbook of the sample's sheets, with its lines replaced or added.</summary>
     Public Function Open(ByVal name As String, ParamArray ByVal lines As String()) As Workbook
-        Load()
         Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "meldania-tests")
         IO.Directory.CreateDirectory(folder)
         Dim path = IO.Path.Combine(folder, name)
