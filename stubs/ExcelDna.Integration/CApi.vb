@@ -17,7 +17,9 @@ Namespace ExcelStandIn
     Public Module CApi
         Public StatusText As String = ""
         Public ReadOnly Toolbars As New Dictionary(Of String, List(Of Object()))(StringComparer.OrdinalIgnoreCase)
-        Public ReadOnly MenuBars As New Dictionary(Of Integer, List(Of MenuItem))
+        ''' <summary>Menu bars by number; bar 7 is Excel's built-in bar of shortcut menus (4 to 6: cells, columns, rows).</summary>
+        Public ReadOnly MenuBars As New Dictionary(Of Integer, List(Of MenuItem)) From {
+            {7, {"Toolbar", "Toolbar Button", "Workbook Tabs", "Cell", "Column", "Row"}.Select(Function(n) New MenuItem With {.Name = n}).ToList()}}
         Public ActiveBar As Integer = 10
 
         Public Function [Call](ByVal fn As Integer, ByVal a As Object()) As Object

@@ -27,6 +27,7 @@ Module Program
 
     Private Sub Start()
         Dim args As String() = AppDomain.CurrentDomain.GetData("args")
+        Watch.Start()
         Host.Load(args(0))
         Host.Open(args(1))
         Dim reader As New Threading.Thread(Sub()
@@ -39,7 +40,6 @@ Module Program
                                            End Sub) With {.IsBackground = True}
         reader.Start()
         Pump.Start()
-        Watch.Start()
         Forms.Application.Run()
     End Sub
 

@@ -11,6 +11,9 @@ Public Class MenuAndDrawingTests
         Assert.Equal({"MELDANIACommand1", "-", "MELDANIACommand2", "NewCommandName", "MELDANIACommand6"}, bar(0).Items.Select(Function(c) c.Name))
         Assert.True(bar(0).Items(0).Checked)
         Assert.False(bar(0).Items(2).Enabled)
+        For Each shortcut In CApi.MenuBars(7).Skip(3)
+            Assert.Equal({"MELDANIACommand5", "MELDANIACommand6"}, shortcut.Items.Select(Function(c) c.Name))
+        Next
         Answer("OK")
         Host.Run(bar(0).Items(0).Macro)
         Assert.Contains("Active MenuBar ID : " & CApi.ActiveBar, Said.Single())
