@@ -303,11 +303,10 @@ Module Debug
         input = (MsgBox("RESET : Do you want to Protect Gantt Chart against change ?", vbYesNo, " MELDANIA"))
 
         If input = vbYes Then
-            ' This works on whatever sheet is active and does not switch to Gantt first. It raises
-            ' an error if that sheet has no GanttChart.
-            XL.ActiveSheet.ChartObjects("GanttChart").Chart.ProtectSelection = True
+            ' This works on the Gantt sheet's chart whatever sheet is active.
+            XL.Worksheets("Gantt").ChartObjects("GanttChart").Chart.ProtectSelection = True
         Else
-            XL.ActiveSheet.ChartObjects("GanttChart").Chart.ProtectSelection = False
+            XL.Worksheets("Gantt").ChartObjects("GanttChart").Chart.ProtectSelection = False
         End If
 
     End Function

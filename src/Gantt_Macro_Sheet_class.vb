@@ -85,10 +85,10 @@ Public Class GanttSheetClass
             'If current line is >MaxElementAllowed... get out of here
             If NbKeyOK = 0 And XlCall.Excel(XlCall.xlfCaller).RowFirst > MaxElementAllowed Then Exit Function
 
-            ' WBS and EndDate must be parallel and in the same order. Array.IndexOf compares with
-            ' Equals, so a string Link never matches a numeric WBS cell. A miss gives -1, the
-            ' index throws, and Catch returns #N/A.
-            If Link <> "" Then GanttE = EndDate(Array.IndexOf(WBS, Link))
+            ' WBS and EndDate must be parallel and in the same order. WBS cells are compared as
+            ' text, so a Link also matches a numeric WBS cell. A miss gives -1, the index throws,
+            ' and Catch returns #N/A.
+            If Link <> "" Then GanttE = EndDate(Array.FindIndex(WBS, Function(w) Convert.ToString(w) = Link))
 
         Catch ex As Exception
             ' Use our VBA ErrorHandler routine

@@ -11,8 +11,9 @@ Public Class MilestoneSheetClass
    Description:="Private Function Milestone A")> _
     Public Shared Function MilestoneA(ByVal MilestoneStatus As Object, ByVal MilestoneTask As String, ByVal TaskName As Object(), ByVal EndDate As Object()) As Object
 
-        ' Stays #N/A only until a branch below replaces it; every path assigns a new value.
+        ' Stays #N/A for an open milestone whose task is not in TaskName.
         MilestoneA = ExcelError.ExcelErrorNA
+        Dim idx As Integer = Array.IndexOf(TaskName, MilestoneTask)
 
         ' A status that is not text, such as an empty cell, is treated as open and takes the
         ' task's end date.
@@ -22,10 +23,10 @@ Public Class MilestoneSheetClass
             If MilestoneStatus = "Closed" Or MilestoneStatus = "Cancelled" Or MilestoneStatus = "Completed" Then
                 MilestoneA = Now()
             Else
-                MilestoneA = EndDate(Array.IndexOf(TaskName, MilestoneTask))
+                If idx <> -1 Then MilestoneA = EndDate(idx)
             End If
         Else
-            MilestoneA = EndDate(Array.IndexOf(TaskName, MilestoneTask))
+            If idx <> -1 Then MilestoneA = EndDate(idx)
         End If
 
     End Function
@@ -37,7 +38,9 @@ Public Class MilestoneSheetClass
     <ExcelFunction(IsHidden:=True, IsMacroType:=True, Category:="MELDANIA", _
    Description:="Private Function Milestone B")> _
     Public Shared Function MilestoneB(ByVal MilestoneTask As String, ByVal TaskName As Object(), ByVal WBS As Object()) As Object
-        Return WBS(Array.IndexOf(TaskName, MilestoneTask))
+        Dim idx As Integer = Array.IndexOf(TaskName, MilestoneTask)
+        If idx = -1 Then Return ExcelError.ExcelErrorNA
+        Return WBS(idx)
     End Function
 
     '------------------------------------------------------------

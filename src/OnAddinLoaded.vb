@@ -32,11 +32,11 @@ Public Module OnAddinLoaded
             ' "[Plan.xlsx]Gantt".
             ActiveWorkbookName = "[" & XlCall.Excel(XlCall.xlfGetDocument, 88) & "]"
             If TypeOf XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Gantt!A1", True) Is ExcelError Then
-                ActiveWorkbookName = "InvalidWorkbook"
                 MsgBox("Invalid Workbook Name (Blank/Exotic caracters)" & vbCr & _
                 "Rename your workbook", MsgBoxStyle.Information, " MELDANIA")
 
                 WriteToTempLog("Invalid workbook name - Invalid caracters : " & ActiveWorkbookName)
+                ActiveWorkbookName = "InvalidWorkbook"
                 ' This skips event setup and the error-check change, but Finally still logs the
                 ' name.
                 Exit Try
@@ -44,8 +44,9 @@ Public Module OnAddinLoaded
 
             DefineAPIEvent()
 
-            ' Save the setting before switching it off. Reversing the order would store False.
-            ExcelErrorCheckingStatus = XL.ErrorCheckingOptions.BackgroundChecking           ' Current Excel Error Checking Status
+            ' Save the setting before switching it off. Reversing the order would store False. A
+            ' later open finds it already off, so a saved True is kept.
+            ExcelErrorCheckingStatus = ExcelErrorCheckingStatus Or XL.ErrorCheckingOptions.BackgroundChecking           ' Current Excel Error Checking Status
             XL.ErrorCheckingOptions.BackgroundChecking = False                              ' Switch off error checking to prevent the canning sub of MELDANIA errors
 
         Catch ex As Exception

@@ -30,6 +30,8 @@ Public Class GanttTests
         Assert.Equal(46094.0, Host.Evaluate("GanttE", "1.2", Ref("Gantt[WBS]"), Ref("Gantt[End]")))
         Assert.Equal("No Link", Host.Evaluate("GanttE", "", Ref("Gantt[WBS]"), Ref("Gantt[End]")))
         Assert.Equal(ExcelError.ExcelErrorNA, Host.Evaluate("GanttE", "9.9", Ref("Gantt[WBS]"), Ref("Gantt[End]")))
+        Sheet("Gantt").SetCell(6, 2, 2.0)
+        Assert.Equal(46115.0, Host.Evaluate("GanttE", "2", Ref("Gantt[WBS]"), Ref("Gantt[End]")))
     End Sub
 
     <Fact> Sub RowsPastTheFreeLimitGetNoResult()

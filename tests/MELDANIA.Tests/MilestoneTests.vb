@@ -10,8 +10,10 @@ Public Class MilestoneTests
         Next
         Assert.Equal(46094.0, Host.Evaluate("MilestoneA", "Open", "Build", tasks, Ref("Gantt[End]")))
         Assert.Equal(46094.0, Host.Evaluate("MilestoneA", Nothing, "Build", tasks, Ref("Gantt[End]")))
+        Assert.Equal(ExcelError.ExcelErrorNA, Host.Evaluate("MilestoneA", "Open", "Nowhere", tasks, Ref("Gantt[End]")))
+        Assert.Equal(ExcelError.ExcelErrorNA, Host.Evaluate("MilestoneA", Nothing, "Nowhere", tasks, Ref("Gantt[End]")))
         Assert.Equal("1.2", Host.Evaluate("MilestoneB", "Build", tasks, Ref("Gantt[WBS]")))
-        Assert.Equal(ExcelError.ExcelErrorValue, Host.Evaluate("MilestoneB", "Nowhere", tasks, Ref("Gantt[WBS]")))
+        Assert.Equal(ExcelError.ExcelErrorNA, Host.Evaluate("MilestoneB", "Nowhere", tasks, Ref("Gantt[WBS]")))
     End Sub
 
     <Fact> Sub SymbolDateIsHiddenWhenFinishedOrWithoutDueDate()
