@@ -26,7 +26,7 @@ Module MELDANIAQuickAccess
             End Select
 
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ' The log reads the sheet and selection after the action, so it records where the
             ' action left the user.
@@ -48,7 +48,7 @@ Module MELDANIAQuickAccess
                     ManageElement.DeleteElement()
             End Select
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: Hit + with " & XL.ActiveSheet.Name & "/" & TypeName(XL.Selection))
         End Try
@@ -61,7 +61,7 @@ Module MELDANIAQuickAccess
             ' Shift left is (31, 31) and shift right is (-31, -31).
             If XL.ActiveSheet.Name = "Gantt" Then Chart.GanttChart_ChangeMinMax(31, -31)
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: RibbonZoomIn")
         End Try
@@ -72,7 +72,7 @@ Module MELDANIAQuickAccess
         Try
             If XL.ActiveSheet.Name = "Gantt" Then Chart.GanttChart_ChangeMinMax(-31, 31)
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: RibbonZoomOut")
         End Try
@@ -82,7 +82,7 @@ Module MELDANIAQuickAccess
         Try
             If XL.ActiveSheet.Name = "Gantt" Then Chart.GanttChart_ChangeMinMax(31, 31)
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: Hit Left with " & XL.ActiveSheet.Name & "/" & TypeName(XL.Selection))
         End Try
@@ -92,7 +92,7 @@ Module MELDANIAQuickAccess
         Try
             If XL.ActiveSheet.Name = "Gantt" Then Chart.GanttChart_ChangeMinMax(-31, -31)
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: Hit Right with " & XL.ActiveSheet.Name & "/" & TypeName(XL.Selection))
         End Try
@@ -109,7 +109,7 @@ Module MELDANIAQuickAccess
                 If XL.Range("GanttAxeResolution").Value = 5 Then XL.Range("GanttAxeResolution").Value = 4  '* Avoid exactdividers of 60
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT:Increase Axe resol : ")
         End Try
@@ -124,7 +124,7 @@ Module MELDANIAQuickAccess
                 If XL.Range("GanttAxeResolution").Value = 5 Then XL.Range("GanttAxeResolution").Value = 6  '* Avoid exactdividers of 60
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT:Decrease Axe resol : ")
         End Try
@@ -143,7 +143,7 @@ Module MELDANIAQuickAccess
                 MsgBox("Select the " & SheetTarget & " sheet first")
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT:CreateObject : " & SheetTarget)
         End Try
@@ -159,7 +159,7 @@ Module MELDANIAQuickAccess
                 MsgBox("Select the " & SheetTarget & " sheet first")
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT:DeleteObject : " & SheetTarget)
         End Try
@@ -177,7 +177,7 @@ Module MELDANIAQuickAccess
                 Call GanttEventAPI.EventAPI_GanttActivation()
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: Select Task with " & XL.ActiveSheet.Name)
         End Try
@@ -192,7 +192,7 @@ Module MELDANIAQuickAccess
                 Call ActionEventAPI.EventAPI_ActionActivation()
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: Select Action with " & XL.ActiveSheet.Name)
         End Try
@@ -207,7 +207,7 @@ Module MELDANIAQuickAccess
                 Call MilestoneEventAPI.EventAPI_MilestoneActivation()
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: Select Milestone with " & XL.ActiveSheet.Name)
         End Try
@@ -223,7 +223,7 @@ Module MELDANIAQuickAccess
                 Call ResourceEventAPI.EventAPI_ResourceActivation()
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: Select Resource with " & XL.ActiveSheet.Name)
         End Try
@@ -233,7 +233,7 @@ Module MELDANIAQuickAccess
         Try
             MsgBox("Cost Manager not available", vbInformation, " MELDANIA")
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: Select Cost with " & XL.ActiveSheet.Name)
         End Try
@@ -250,7 +250,7 @@ Module MELDANIAQuickAccess
                 Filter.ViewDefaultFilter()
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: Clear Filter on " & SheetToFilter)
         End Try
@@ -265,7 +265,7 @@ Module MELDANIAQuickAccess
                 Filter.FilterElement(XL.ActiveSheet.Name, False)
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: Filter on " & SheetToFilter)
         End Try
@@ -280,7 +280,7 @@ Module MELDANIAQuickAccess
                 Filter.FilterElement(XL.ActiveSheet.Name, True)
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT: Filter on " & SheetToFilter)
         End Try
@@ -303,7 +303,7 @@ Module MELDANIAQuickAccess
             ' This applies only to the sheet active at the end of the loop.
             XL.ActiveWindow.DisplayOutline = False
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ' ScreenUpdating is restored even when a sheet activation fails.
             XL.Application.ScreenUpdating = True
@@ -331,7 +331,7 @@ Module MELDANIAQuickAccess
             ' left.
             If ViewFullScreen = True Then XL.ActiveWindow.DisplayOutline = False
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             XL.Application.ScreenUpdating = True
             ErrorHandler.WriteToTempLog("  QAT: Toggle View mode with " & XL.ActiveSheet.Name)
@@ -346,7 +346,7 @@ Module MELDANIAQuickAccess
             HelpForm.ShowDialog()
             HelpForm = Nothing
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT:Display Help")
         End Try
@@ -362,7 +362,7 @@ Module MELDANIAQuickAccess
                 MsgBox(" No Errors in Log file", vbInformation, " MELDANIA")
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT:Display Log")
         End Try
@@ -373,7 +373,7 @@ Module MELDANIAQuickAccess
         Try
             Registration.RegisterMachine()
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT:Register")
         End Try
@@ -387,7 +387,7 @@ Module MELDANIAQuickAccess
             If Not XL.AutoRecover.Enabled Then XL.AutoRecover.Enabled = True
             MsgBox("Excel AutoRecover Feature Enable" & vbCr & " (Period : " & XL.AutoRecover.Time & " minutes)", vbInformation, "  MELDANIA")
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             ErrorHandler.WriteToTempLog("  QAT:AutoRecover")
         End Try
@@ -412,7 +412,7 @@ Module MELDANIAQuickAccess
                 XL.ActiveWorkbook.SaveAs(XL.ActiveWorkbook.Path & "\" & XL.ActiveWorkbook.Name, FileFormatNum, , , , False)
             End If
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             XL.DisplayAlerts = True
             ErrorHandler.WriteToTempLog("  QAT:AutoBackup")
@@ -439,7 +439,7 @@ Module MELDANIAQuickAccess
             XL.ActiveWorkbook.SaveCopyAs(XL.ActiveWorkbook.Path & "\" & FileNameNoExt & FileExt)
             MsgBox("Saved Copy As : " & vbCr & vbCr & FileNameNoExt & FileExt, vbInformation, "  MELDANIA")
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             XL.DisplayAlerts = True
             ErrorHandler.WriteToTempLog("Save Workbook Event : " & FileNameNoExt & FileExt)
@@ -490,7 +490,7 @@ Module MELDANIAQuickAccess
             End If
             XL.ActiveWindow.Zoom = 100
         Catch myError As Exception
-            ErrorHandler.ErrorDisplay(Err().Number, [myError])
+            ErrorHandler.ErrorDisplay(Err.Number, myError)
         Finally
             XL.Application.ScreenUpdating = True
             ErrorHandler.WriteToTempLog("  QAT:AutoFitView with Zoom")
