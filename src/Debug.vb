@@ -16,10 +16,6 @@ Module Debug
     <ExcelFunction(IsHidden:=True)> _
     Function DisplaySystemInfo() As Boolean
 
-        Dim CurrentAssembly As System.Reflection.Assembly
-        ' The result is never read and plays no part in any of the messages below.
-        CurrentAssembly = System.Reflection.Assembly.GetAssembly(New Object().GetType)
-
         Dim Info_1 As String = "User Domain Name : " & System.Environment.UserDomainName.ToString & vbCr
         Dim Info_2 As String = "User Name : " & System.Environment.UserName.ToString & vbCr
         Dim Info_3 As String = "User Name : " & My.User.Name.ToString & vbCr
@@ -194,10 +190,6 @@ Module Debug
         Const xlErrorBarIncludeBoth As Integer = 1
         Const xlErrorBarTypeCustom As Integer = -4114
 
-        Dim xlErrorBarDirection As Integer = xlX
-        Dim xlErrorBarInclude As Integer = xlErrorBarIncludeBoth
-        Dim xlErrorBarType As Integer = xlErrorBarTypeCustom
-
         ' Activating is needed because every call below goes through ActiveChart.
         XL.Worksheets("Gantt").ChartObjects("GanttChart").Activate()
 
@@ -208,17 +200,17 @@ Module Debug
         ' table columns on the Gantt sheet. SubTask and Progress get only plus-side bars. For
         ' example, a point at x = 10 with 5 in SubTaskSerie draws a bar from 10 to 15.
         XL.ActiveChart.SeriesCollection("SubTask").ErrorBar( _
-           Direction:=xlErrorBarDirection, Include:=xlErrorBarInclude, _
-           Type:=xlErrorBarType, Amount:="='Gantt'!Gantt[SubTaskSerie]", MinusValues:=0)
+           Direction:=xlX, Include:=xlErrorBarIncludeBoth, _
+           Type:=xlErrorBarTypeCustom, Amount:="='Gantt'!Gantt[SubTaskSerie]", MinusValues:=0)
 
         ' SummaryTask is the reverse case: only minus-side bars, taken from SummarySerie.
         XL.ActiveChart.SeriesCollection("SummaryTask").ErrorBar( _
-           Direction:=xlErrorBarDirection, Include:=xlErrorBarInclude, _
-           Type:=xlErrorBarType, Amount:=0, MinusValues:="='Gantt'!Gantt[SummarySerie]")
+           Direction:=xlX, Include:=xlErrorBarIncludeBoth, _
+           Type:=xlErrorBarTypeCustom, Amount:=0, MinusValues:="='Gantt'!Gantt[SummarySerie]")
 
         XL.ActiveChart.SeriesCollection("Progress").ErrorBar( _
-           Direction:=xlErrorBarDirection, Include:=xlErrorBarInclude, _
-           Type:=xlErrorBarType, Amount:="='Gantt'!Gantt[ProgressSerie]", MinusValues:=0)
+           Direction:=xlX, Include:=xlErrorBarIncludeBoth, _
+           Type:=xlErrorBarTypeCustom, Amount:="='Gantt'!Gantt[ProgressSerie]", MinusValues:=0)
 
 
     End Function

@@ -102,7 +102,6 @@ Public Class GanttSheetClass
     End Function
     '--------------------------------------------------------------------------------------------
     <ExcelFunction(Description:="Task position", IsMacroType:=True, IsVolatile:=False, IsHidden:=True, Category:="MELDANIA")> Public Shared Function GanttD(ByVal InputLine As Integer, <ExcelArgument(AllowReference:=True)> ByVal RangeToSum As Object, <ExcelArgument(AllowReference:=True)> ByVal RangeToSumAll As Object)
-        Static rrf As Double = 0.5 ' reference rounding factor
         Dim i, i2 As Integer
 
         Dim nbCell As ExcelReference

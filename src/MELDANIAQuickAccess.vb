@@ -395,7 +395,6 @@ Module MELDANIAQuickAccess
 
     <ExcelFunction(IsHidden:=True)> _
     Public Function MELDANIA_EnableAutoBackup() As Boolean
-        Dim FileExt As String = ".xlsm"
         ' 52 is Excel's macro-enabled workbook format (.xlsm). The format is kept so macros
         ' survive the re-save.
         Dim FileFormatNum As Integer = 52
