@@ -108,19 +108,19 @@ Module Debug
         ' These are Excel sheet visibility values. Very hidden (2) cannot be undone from the
         ' Unhide dialog, only from code. Answering No makes the sheet visible rather than leaving
         ' it as it was.
-        Dim SuperVisibility As Integer = -1
-        Dim SuperVeryHidden As Integer = 2
+        Const xlSheetVisible As Integer = -1
+        Const xlSheetVeryHidden As Integer = 2
 
         ' Like the other functions here without a Return, this one always yields False.
         If MsgBox("RESET : Do you want to SuperHide Sheet ?", vbYesNo, " MELDANIA") = vbYes Then
 
-            XL.Worksheets("Settings").Visible = SuperVeryHidden
+            XL.Worksheets("Settings").Visible = xlSheetVeryHidden
 
             '0 = xlSheetHidden
             '-1 = xlSheetVisible
             '2 = xlSheetVeryHidden
         Else
-            XL.Worksheets("Settings").Visible = SuperVisibility
+            XL.Worksheets("Settings").Visible = xlSheetVisible
         End If
 
     End Function

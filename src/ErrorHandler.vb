@@ -15,7 +15,7 @@ Module ErrorHandler
         ' This keeps the stack trace from the first "MELDANIA." frame onward. If no such frame exists,
         ' InStr returns 0 and Right$ keeps the whole trace.
         Dim ErrorStackTrace As String = Right$(Ex.StackTrace, Len(Ex.StackTrace) - InStr(Ex.StackTrace, "MELDANIA.") + 1)
-        Dim ErrorTimeStamp As String = ""
+        Dim ErrorEnvironment As String = ""
         Dim ErrorContext As String = ""
 
         Try
@@ -30,10 +30,10 @@ Module ErrorHandler
                                 "  AT : " & ErrorStackTrace & vbCr
 
             ' Log error
-            ErrorTimeStamp = "AddIn " & DLLversion & "/Excel " & XL.Version & "/Runtime " & Environment.Version.ToString & "/Windows " & My.Computer.Info.OSPlatform.ToString
+            ErrorEnvironment = "AddIn " & DLLversion & "/Excel " & XL.Version & "/Runtime " & Environment.Version.ToString & "/Windows " & My.Computer.Info.OSPlatform.ToString
 
             Using LogStreamWriter As StreamWriter = File.AppendText(ErrorFile)                 ' Log file for MELDANIA development
-                LogStreamWriter.WriteLine(Now & " - " & ErrorTimeStamp)
+                LogStreamWriter.WriteLine(Now & " - " & ErrorEnvironment)
                 LogStreamWriter.WriteLine(Now & " - " & ErrorContext)
             End Using
 

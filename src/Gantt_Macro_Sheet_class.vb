@@ -104,8 +104,8 @@ Public Class GanttSheetClass
     <ExcelFunction(Description:="Task position", IsMacroType:=True, IsVolatile:=False, IsHidden:=True, Category:="MELDANIA")> Public Shared Function GanttD(ByVal InputLine As Integer, <ExcelArgument(AllowReference:=True)> ByVal RangeToSum As Object, <ExcelArgument(AllowReference:=True)> ByVal RangeToSumAll As Object)
         Dim i, i2 As Integer
 
-        Dim nbCell As ExcelReference
-        Dim XlAutoCalcFlag As Integer
+        Dim CallerCell As ExcelReference
+        Dim RowHeight As Integer
 
         ' Excel treats a macro type function that takes reference arguments as volatile. This call
         ' clears that, so the cell recalculates only when its inputs change.
@@ -118,16 +118,16 @@ Public Class GanttSheetClass
             If NbKeyOK = 0 And XlCall.Excel(XlCall.xlfCaller).RowFirst > MaxElementAllowed Then Exit Function
 
             'Presence of the result....
-            nbCell = XlCall.Excel(XlCall.xlfCaller)
+            CallerCell = XlCall.Excel(XlCall.xlfCaller)
             ' GET.CELL type 17 is the row height in points. A hidden or collapsed row has height 0
             ' and gets #N/A.
-            XlAutoCalcFlag = XlCall.Excel(XlCall.xlfGetCell, 17, nbCell)
+            RowHeight = XlCall.Excel(XlCall.xlfGetCell, 17, CallerCell)
 
             ' SUBTOTAL 3 counts non-blank cells including hidden rows, and 103 counts only visible
             ' ones.
             i = XlCall.Excel(XlCall.xlfSubtotal, 3, RangeToSumAll) - 1
 
-            If XlAutoCalcFlag <> 0 Then
+            If RowHeight <> 0 Then
                 i2 = XlCall.Excel(XlCall.xlfSubtotal, 103, RangeToSum) - 1
                 ' 10 cells in RangeToSumAll gives i = 9. With 4 visible cells in RangeToSum, i2 =
                 ' 3, so the result is 100 * 4.5 / 12 = 37.5. The denominator is count + 2, at

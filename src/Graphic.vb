@@ -33,33 +33,33 @@ Module Graphic
         Dim printable As Boolean
         printable = True
 
-        Dim OLDLeft As Object
-        Dim OLDTop As Object
+        Dim TopLeftCell As Object
+        Dim BottomRightCell As Object
         
         If InitModule.XL.ActiveSheet.Name = "Rectangle" Then
             ActiveWorkbookName = "[" & XlCall.Excel(XlCall.xlfGetDocument, 88) & "]"
             ' Passing True reads the text as an A1-style reference.
-            OLDLeft = XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Rectangle!B17", True)
-            OLDTop = XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Rectangle!C19", True)
+            TopLeftCell = XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Rectangle!B17", True)
+            BottomRightCell = XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Rectangle!C19", True)
             TypeObject = 6
-            XlCall.Excel(XlCall.xlfCreateObject, TypeObject, OLDLeft, left, top, OLDTop, height, width, "Coucou", printable, Nothing)
+            XlCall.Excel(XlCall.xlfCreateObject, TypeObject, TopLeftCell, left, top, BottomRightCell, height, width, "Coucou", printable, Nothing)
             ChangeObjectPattern()
         End If
 
         If InitModule.XL.ActiveSheet.Name = "Line" Then
-            OLDLeft = XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Line!B17", True)
-            OLDTop = XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Line!C19", True)
+            TopLeftCell = XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Line!B17", True)
+            BottomRightCell = XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Line!C19", True)
             TypeObject = 1
-            XlCall.Excel(XlCall.xlfCreateObject, TypeObject, OLDLeft, left, top, OLDTop, height, width, "Coucou", printable, Nothing)
+            XlCall.Excel(XlCall.xlfCreateObject, TypeObject, TopLeftCell, left, top, BottomRightCell, height, width, "Coucou", printable, Nothing)
             ChangeObjectPattern()
         End If
 
         If InitModule.XL.ActiveSheet.Name = "Other" Then
-            OLDLeft = XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Other!B17", True)
-            OLDTop = XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Other!C19", True)
+            TopLeftCell = XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Other!B17", True)
+            BottomRightCell = XlCall.Excel(XlCall.xlfTextref, ActiveWorkbookName & "Other!C19", True)
             ' ChangeObjectPattern is not called here, since it handles no type but 6 and 1.
             TypeObject = XlCall.Excel(XlCall.xlfInput, "Enter Type Num", 1)
-            XlCall.Excel(XlCall.xlfCreateObject, TypeObject, OLDLeft, left, top, OLDTop, height, width, "Coucou", printable, Nothing)
+            XlCall.Excel(XlCall.xlfCreateObject, TypeObject, TopLeftCell, left, top, BottomRightCell, height, width, "Coucou", printable, Nothing)
         End If
     End Sub
 

@@ -12,9 +12,9 @@ Module IHM
             ' Value is the name's formula text, so the window opens only when it refers to exactly
             ' =1. A missing name throws and goes to ErrorDisplay.
             If XL.ActiveWorkbook.Names("MELDANIA_WarningDisplay" & MessageID).Value = "=1" Then
-                Dim myfulfillrequirements As New Form1
+                Dim WarningForm As New Form1
                 ' Show is modeless and returns at once.
-                myfulfillrequirements.Show()
+                WarningForm.Show()
             End If
 
         Catch ex As Exception

@@ -49,5 +49,5 @@ Module InitModule
     ''' <summary>
     ''' Nothing when the Email key is absent from appSettings.
     ''' </summary>
-    Friend Config1 As String = ConfigurationManager.AppSettings("Email")
+    Friend ConfigEmail As String = ConfigurationManager.AppSettings("Email")
 End Module

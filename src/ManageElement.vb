@@ -33,10 +33,10 @@ Module ManageElement
             End If
 
             If XL.ActiveSheet.Name <> "Gantt" Then
-                Dim ColProgress = XL.Range(XL.ActiveSheet.Name & "[Task]").Column
+                Dim ColTask = XL.Range(XL.ActiveSheet.Name & "[Task]").Column
                 ' ExcelReference is zero-based, so the one-based row points one row lower, at the
                 ' inserted row: active row 5 writes to sheet row 6 in the Task column.
-                Dim RngElement As New ExcelReference(CInt(XL.ActiveCell.Row), CInt(ColProgress - 1))
+                Dim RngElement As New ExcelReference(CInt(XL.ActiveCell.Row), CInt(ColTask - 1))
                 RngElement.SetValue("???")
             End If
         Catch ex As Exception

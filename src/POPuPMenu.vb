@@ -24,11 +24,11 @@ Module POPuPMenu
     End Sub
     Public Sub Custom_PopUpMenu_1()
         Dim SubMenu
-        ' Passed as the control Type: 1 adds a button, 10 (FirstMenuPos) a submenu, and 5
+        ' Passed as the control Type: 1 adds a button, 10 a submenu; as the bar Position, 5
         ' (BarPopupPos) makes the bar a popup.
-        Dim MenuBarControlPos = 1
-        Dim FirstMenuPos = 10
-        Dim myBarPos = 0
+        Dim msoControlButton = 1
+        Dim msoControlPopup = 10
+        Dim BarLeftPos = 0
         Dim BarTopPos = 1
         Dim BarRightPos = 2
         Dim BarBottomPos = 3
@@ -39,25 +39,25 @@ Module POPuPMenu
         'Add a new shortcut menu.
         Dim myBar = InitModule.XL.CommandBars.Add(Name:=Mname, Position:=BarPopupPos, MenuBar:=False, Temporary:=True)
         'Add button to the shortcut menu.
-        With myBar.Controls.Add([Type]:=MenuBarControlPos)
+        With myBar.Controls.Add([Type]:=msoControlButton)
             .Caption = "Shift Left"
             .FaceId = 71
             ' OnAction names a macro Excel looks up when the button is clicked.
             .OnAction = "MELDANIA_ShiftLeft"
         End With
         'Create a new submenu.
-        SubMenu = myBar.Controls.Add([Type]:=FirstMenuPos)
+        SubMenu = myBar.Controls.Add([Type]:=msoControlPopup)
         With SubMenu
             .Caption = "My Special Menu"
             'Add button to submenu.
-            With .Controls.Add([Type]:=MenuBarControlPos)
+            With .Controls.Add([Type]:=msoControlButton)
                 .Caption = "Button 1 in menu"
                 .FaceId = 71
                 .OnAction = "TestMacro"
             End With
         End With
 
-        With myBar.Controls.Add([Type]:=MenuBarControlPos)
+        With myBar.Controls.Add([Type]:=msoControlButton)
             .Caption = "Button 3"
             .FaceId = 73
             .OnAction = "TestMacro"

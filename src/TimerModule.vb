@@ -3,20 +3,20 @@ Module TimerModule
 #Region "Timer"
 
     ''' <summary>
-    ''' Milliseconds from the last Start call; Stop reads it without resetting it.
+    ''' Tick count in milliseconds at the last Start call; Stop reads it without resetting it.
     ''' </summary>
-    Private tim As Long
+    Private StartTickCount As Long
 
     Public Sub TimerExecution(ByVal Type As String)
 
         Try
             ' Type values other than "Start" and "Stop" do nothing.
             If Type = "Start" Then
-                tim = Environment.TickCount
+                StartTickCount = Environment.TickCount
             End If
             If Type = "Stop" Then
                 ' Milliseconds divided by 1000, so 2500 ticks shows 2.5 seconds.
-                MsgBox("Executed in : " & ((Environment.TickCount - tim) / 1000) & " seconds")
+                MsgBox("Executed in : " & ((Environment.TickCount - StartTickCount) / 1000) & " seconds")
             End If
 
         Catch ex As Exception

@@ -2,7 +2,7 @@ Imports ExcelDna.Integration
 
 Friend Class Toolbar
 
-    Public Sub ToolbarSamble()
+    Public Sub ToolbarSample()
 
         Dim myToolbar(,) As Object = {{1, "HiddenButton1Macro"}, {2, "VisibleButton2Macro"}}
 
