@@ -4,7 +4,7 @@ Module Filter
 
 #Region "Constant"
 
-    Private Const xlAnd = 1
+    Friend Const xlAnd = 1
     Private Const xlOr = 2
     Private Const xlAscending = 1
     Private Const xlDescending = 2

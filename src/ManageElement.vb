@@ -89,7 +89,7 @@ Module ManageElement
 
                 If Sheet = "Milestone" Or XL.ActiveSheet.Name = "Action" Then
                     XL.ActiveSheet.ListObjects(XL.ActiveSheet.Name).Range.AutoFilter(XL.Range(XL.ActiveSheet.Name & "[Status]").Column, _
-                         "<>Cancelled", 1, "<>Closed")
+                         "<>Cancelled", xlAnd, "<>Closed")
                 End If
 
             End If
