@@ -19,11 +19,11 @@ Public Class ActionSheetClass
         ' Only these three exact, case-sensitive texts stamp the current time. Any other text, or
         ' a non-text status, returns the linked task's end date.
         If TypeOf ActionStatus Is String Then
-            If (ActionStatus = "Closed") Or (ActionStatus = "Cancelled") Or (ActionStatus = "Completed") Then ActionA = Now Else ActionA = (EndDate(Array.IndexOf(TaskName, (ActionTask))))
+            If (ActionStatus = "Closed") Or (ActionStatus = "Cancelled") Or (ActionStatus = "Completed") Then ActionA = Now Else ActionA = EndDate(Array.IndexOf(TaskName, ActionTask))
         Else
             ' There is no Try here, so a task missing from TaskName gives index -1 and throws out
             ' of the function.
-            ActionA = (EndDate(Array.IndexOf(TaskName, (ActionTask))))
+            ActionA = EndDate(Array.IndexOf(TaskName, ActionTask))
         End If
 
     End Function
@@ -34,7 +34,7 @@ Public Class ActionSheetClass
 
         ' TaskName and WBS must be parallel and in the same order. A missing task gives index -1
         ' and throws.
-        ActionB = WBS(Array.IndexOf(TaskName, (ActionTask)))
+        ActionB = WBS(Array.IndexOf(TaskName, ActionTask))
     End Function
 
     '--------------------------------------------------------------------------------------------
