@@ -3,7 +3,7 @@ Imports ExcelDna.Integration
 Module CellMenu
 
 
-    Const msoControlButton = 1
+    Friend Const msoControlButton = 1
     Public Sub ResetMenu()
         InitModule.XL.CommandBars("Cell").Reset()
         InitModule.XL.CommandBars("Row").Reset()

@@ -26,7 +26,6 @@ Module POPuPMenu
         Dim SubMenu
         ' Passed as the control Type: 1 adds a button, 10 a submenu; as the bar Position, 5
         ' (BarPopupPos) makes the bar a popup.
-        Dim msoControlButton = 1
         Dim msoControlPopup = 10
         Dim BarLeftPos = 0
         Dim BarTopPos = 1
